@@ -42,6 +42,8 @@ Public Class frmMain
         Else
             m_AppDigital = "https://qscd.digitalsign.pt"
         End If
+        ' ELDARIX_QSCD_URL, when set, points the form at another signing host (such as a local one).
+        If Environ("ELDARIX_QSCD_URL") <> "" Then m_AppDigital = Environ("ELDARIX_QSCD_URL")
 
         m_NifEmpresa = sNifEmpresa
         m_ConnectString = sconnectString
