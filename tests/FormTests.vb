@@ -8,7 +8,7 @@ Imports Xunit
 ' Drives frmMain as the invoicing system starts it, against the stand-ins of stubs/ run in this process.
 Public Class FormTests
     Private Const Nif As String = "500000000"
-    Private Const Ligacao As String = "Server=127.0.0.1,14331;Database=Faturacao;User Id=sa;Password=x"
+    Private Const BaseDados As String = "Server=127.0.0.1,14331;Database=Faturacao;User Id=sa;Password=x"
 
     Shared Sub New()
         Dim _auth = Path.GetTempFileName()
@@ -38,7 +38,7 @@ Public Class FormTests
         Assert.True(condicao())
     End Sub
 
-    Private Shared Function Abrir(teste As Boolean, Optional ligacao As String = Ligacao) As frmMain
+    Private Shared Function Abrir(teste As Boolean, Optional ligacao As String = BaseDados) As frmMain
         Dim _f As New frmMain("Faturacao", Nif, teste, ligacao)
         _f.Show()
         Return _f
@@ -71,11 +71,16 @@ Public Class FormTests
         End Using
     End Sub
 
-    Private Shared Function Validado(Optional ligacao As String = Ligacao) As frmMain
-        Dim _f = Abrir(True, ligacao)
+    Private Shared Function ComToken(teste As Boolean, Optional ligacao As String = BaseDados) As frmMain
+        Dim _f = Abrir(teste, ligacao)
         CodigoDoServico(_f)
         _f.btToken.PerformClick()
         Esperar(Function() _f.pnAuth.Visible)
+        Return _f
+    End Function
+
+    Private Shared Function Validado(Optional ligacao As String = BaseDados) As frmMain
+        Dim _f = ComToken(True, ligacao)
         _f.TOTPID.Text = "TOTP-TESTE"
         _f.btAuth.PerformClick()
         Assert.True(_f.pnReg.Visible)
@@ -95,7 +100,7 @@ Public Class FormTests
     Public Sub OpensWithTheTitleAndSecretsOfEachEnvironment()
         Using _f = Abrir(True)
             Assert.Equal("Faturacao (Ambiente de Teste)", _f.Text)
-            Assert.Equal(Ligacao, _f.Label1.Text)
+            Assert.Equal(BaseDados, _f.Label1.Text)
             Assert.Equal("YOUR_TEST_CLIENT_SECRET", _f.txSecret.Text)
             Assert.Equal("YOUR_TOTP_ID", _f.TOTPID.Text)
         End Using
@@ -131,10 +136,7 @@ Public Class FormTests
 
     <Fact>
     Public Sub TokenStepAcceptsTheServiceCodeAndRejectsAWrongOne()
-        Using _f = Abrir(True)
-            CodigoDoServico(_f)
-            _f.btToken.PerformClick()
-            Esperar(Function() _f.pnAuth.Visible)
+        Using _f = ComToken(True)
             Assert.Equal("Token obtido com sucesso", _f.Info.Text)
             Assert.NotEqual("", _f.ecrToken.Text)
             Assert.False(_f.btToken.Enabled)
@@ -155,15 +157,28 @@ Public Class FormTests
             Assert.Equal("CERT-TESTE", _f.ecrAlias.Text)
             Assert.False(_f.pnAuth.Enabled)
         End Using
-        Using _f = Abrir(True)
-            CodigoDoServico(_f)
-            _f.btToken.PerformClick()
-            Esperar(Function() _f.pnAuth.Visible)
+        Using _f = ComToken(True)
             _f.TOTPID.Text = "TOTP-DESCONHECIDO"
             _f.btAuth.PerformClick()
             Assert.Equal("Falha ao validar autorizador...", _f.Info.Text)
             Assert.False(_f.pnReg.Visible)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub HelpButtonOpensTheAuthenticatorsPageOfTheEnvironment()
+        Dim _pasta = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName
+        Dim _saida = Path.Combine(_pasta, "url")
+        File.WriteAllText(Path.Combine(_pasta, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> " & _saida & vbLf)
+        System.Diagnostics.Process.Start("chmod", "+x " & Path.Combine(_pasta, "xdg-open")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", _pasta & ":" & Environment.GetEnvironmentVariable("PATH"))
+        For Each _teste In {True, False}
+            Using _f = ComToken(_teste)
+                _f.btweb.PerformClick()
+            End Using
+        Next
+        Esperar(Function() File.Exists(_saida) AndAlso File.ReadAllLines(_saida).Length = 2)
+        Assert.Equal({"https://gapi-dev.digitalsign.pt/#/authenticators", "https://gapi.digitalsign.pt/#/authenticators"}, File.ReadAllLines(_saida))
     End Sub
 
     <Fact>
