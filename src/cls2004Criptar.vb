@@ -1,9 +1,8 @@
 Imports System.Security.Cryptography
 Imports System.Text
 
-' Encrypts a text for ConfigDoc.InfoKey: AES-256-CBC (PKCS7) with the SHA-256 hash of the UTF-8
-' key as key, a random 16-byte IV written before the cipher text, and the whole in Base64.
-' The UTF-8 text is what is encrypted.
+' Encrypts a text for ConfigDoc.InfoKey: its UTF-8 bytes with AES-256-CBC (PKCS7), keyed by the
+' SHA-256 hash of the UTF-8 key, a random 16-byte IV written before the cipher text, all in Base64.
 Public Class cls2004Criptar
     Public Valido As Boolean
     Public Texto As String
@@ -20,7 +19,7 @@ Public Class cls2004Criptar
                 Valido = True
             End Using
         Catch ex As Exception
-            Texto = ""
+            ' Valido stays False.
         End Try
     End Sub
 

@@ -18,7 +18,7 @@ Public Module Qscd
         Servir(If(args.Length > 0, CInt(args(0)), 8765))
     End Sub
 
-    Public Sub Servir(porta As Integer)
+    Private Sub Servir(porta As Integer)
         Dim _listener As New HttpListener
         _listener.Prefixes.Add("http://127.0.0.1:" & porta & "/")
         _listener.Start()
@@ -29,6 +29,8 @@ Public Module Qscd
                 Responder(_c)
             Catch ex As Exception
                 Console.WriteLine(ex.Message)
+                _c.Response.StatusCode = 500
+                _c.Response.Close()
             End Try
         Loop
     End Sub

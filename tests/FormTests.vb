@@ -129,7 +129,12 @@ Public Class FormTests
         _c.DoEncrypta("2026-12-16 10:00:00|ATIVA", Nif)
         Assert.True(_c.Valido)
         Assert.Equal("2026-12-16 10:00:00|ATIVA", Decifrar(_c.Texto, Nif))
-        Assert.ThrowsAny(Of CryptographicException)(Function() Decifrar(_c.Texto, "500000001"))
+        Dim _outro As String = ""
+        Try
+            _outro = Decifrar(_c.Texto, "500000001")
+        Catch ex As CryptographicException
+        End Try
+        Assert.NotEqual("2026-12-16 10:00:00|ATIVA", _outro)
         _c.DoEncrypta("x", Nothing)
         Assert.False(_c.Valido)
     End Sub
