@@ -108,7 +108,8 @@ Public Module SqlServer
                 If _k <> &HFFFF Then _b.Write(_r.ReadBytes(_k), 0, _k)
             End If
             ' The statement comes first, then the declarations and the parameters.
-            If _sql Is Nothing Then _sql = Encoding.Unicode.GetString(_b.ToArray()) Else _p(_nome) = Encoding.Unicode.GetString(_b.ToArray())
+            Dim _v = Encoding.Unicode.GetString(_b.ToArray())
+            If _sql Is Nothing Then _sql = _v Else _p(_nome) = _v
         End While
         Resposta(w, _sql, _p, True)
     End Sub
