@@ -125,7 +125,7 @@ Public Class frmMain
         Dim _w As WebBrowser = sender
         Label1.Text = _w.Document.Url.AbsoluteUri
         Dim stringUrl As String = ""
-        Dim stringValidation As String = sHttp & "/?code="
+        Dim stringValidation As String = txHttp.Text.Trim & "/?code="
         stringUrl = Label1.Text
         ' The title can change several times for the same page, so each URL is handled only once.
         If LastResult <> stringUrl Then
@@ -157,34 +157,35 @@ Public Class frmMain
         Try
             Dim Handler As HttpClientHandler = New HttpClientHandler
             Handler.UseCookies = False
-            Dim _Http_Client As HttpClient = New HttpClient(Handler)
+            Using _Http_Client As HttpClient = New HttpClient(Handler)
 
-            Dim _msg As HttpRequestMessage = New HttpRequestMessage
+                Dim _msg As HttpRequestMessage = New HttpRequestMessage
 
-            Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), ("Obter Token..."), False)
-            _msg.Method = HttpMethod.Post
-            _msg.RequestUri = New Uri(m_AppDigital & "/authenticate")
+                Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), ("Obter Token..."), False)
+                _msg.Method = HttpMethod.Post
+                _msg.RequestUri = New Uri(m_AppDigital & "/authenticate")
 
-            _msg.Content = New FormUrlEncodedContent(New Dictionary(Of String, String) From {
-                    {"client_id", txClienteID.Text.Trim},
-                    {"client_secret", txSecret.Text.Trim},
-                    {"grant_type", "authorization_code"},
-                    {"code", txCode.Text.Trim},
-                    {"redirect_uri", txHttp.Text.Trim}
-                 })
-            Using _response As HttpResponseMessage = Await _Http_Client.SendAsync(_msg)
-                ' A non-success status throws here and is reported by the Catch below.
-                _response.EnsureSuccessStatusCode()
-                Dim res2a As String = Await _response.Content.ReadAsStringAsync()
-                If _response.IsSuccessStatusCode Then
-                    Dim _d = JsonConvert.DeserializeObject(res2a)
-                    m_Token = _d("access_token")
-                    Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), "Token obtido com sucesso", True)
-                Else
-                    m_Token = ""
-                    m_Mensagem = " Erro:" & vbCrLf & res2a
-                    Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), m_Mensagem, False)
-                End If
+                _msg.Content = Me.Invoke(New Func(Of HttpContent)(Function() New FormUrlEncodedContent(New Dictionary(Of String, String) From {
+                        {"client_id", txClienteID.Text.Trim},
+                        {"client_secret", txSecret.Text.Trim},
+                        {"grant_type", "authorization_code"},
+                        {"code", txCode.Text.Trim},
+                        {"redirect_uri", txHttp.Text.Trim}
+                     })))
+                Using _response As HttpResponseMessage = Await _Http_Client.SendAsync(_msg)
+                    ' A non-success status throws here and is reported by the Catch below.
+                    _response.EnsureSuccessStatusCode()
+                    Dim res2a As String = Await _response.Content.ReadAsStringAsync()
+                    If _response.IsSuccessStatusCode Then
+                        Dim _d = JsonConvert.DeserializeObject(res2a)
+                        m_Token = _d("access_token")
+                        Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), "Token obtido com sucesso", True)
+                    Else
+                        m_Token = ""
+                        m_Mensagem = " Erro:" & vbCrLf & res2a
+                        Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), m_Mensagem, False)
+                    End If
+                End Using
             End Using
         Catch ex As Exception
             Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), ex.Message, False)
@@ -196,37 +197,41 @@ Public Class frmMain
         Dim _OBJ As Object = New JObject()
         _OBJ("totpID") = TOTPID.Text.Trim
 
-        Using Handler As HttpClientHandler = New HttpClientHandler
-            Using _Http_Client As HttpClient = New HttpClient(Handler)
-                _Http_Client.DefaultRequestHeaders.Clear()
-                _Http_Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
-                _Http_Client.DefaultRequestHeaders.TryAddWithoutValidation("Content-Type", "application/json")
-                _Http_Client.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Bearer", m_Token)
-                ' Result blocks the UI thread until the response arrives.
-                Dim _response As HttpResponseMessage = _Http_Client.PostAsync(New Uri(m_AppDigital & "/totp/getCertificateByTOTPID"),
-                                                                             New StringContent(_OBJ.ToString, Encoding.UTF8, "application/json")).Result
+        Try
+            Using Handler As HttpClientHandler = New HttpClientHandler
+                Using _Http_Client As HttpClient = New HttpClient(Handler)
+                    _Http_Client.DefaultRequestHeaders.Clear()
+                    _Http_Client.DefaultRequestHeaders.Accept.Add(New Headers.MediaTypeWithQualityHeaderValue("application/json"))
+                    _Http_Client.DefaultRequestHeaders.TryAddWithoutValidation("Content-Type", "application/json")
+                    _Http_Client.DefaultRequestHeaders.Authorization = New Headers.AuthenticationHeaderValue("Bearer", m_Token)
+                    ' Result blocks the UI thread until the response arrives.
+                    Dim _response As HttpResponseMessage = _Http_Client.PostAsync(New Uri(m_AppDigital & "/totp/getCertificateByTOTPID"),
+                                                                                 New StringContent(_OBJ.ToString, Encoding.UTF8, "application/json")).Result
 
-                If _response.IsSuccessStatusCode Then
-                    Dim _res = _response.Content.ReadAsStringAsync().Result
-                    Dim _d = JsonConvert.DeserializeObject(_res)
-                    m_certAlias = _d("certAlias")
-                    ecrAlias.Text = m_certAlias
+                    If _response.IsSuccessStatusCode Then
+                        Dim _res = _response.Content.ReadAsStringAsync().Result
+                        Dim _d = JsonConvert.DeserializeObject(_res)
+                        m_certAlias = _d("certAlias")
+                        ecrAlias.Text = m_certAlias
 
-                    pnReg.Visible = True
-                    ' Lock the authenticator inputs once a certificate is found. m_podeRegistar
-                    ' enables registration and the close prompt.
-                    pnAuth.Enabled = False
-                    m_podeRegistar = True
+                        pnReg.Visible = True
+                        ' Lock the authenticator inputs once a certificate is found. m_podeRegistar
+                        ' enables registration and the close prompt.
+                        pnAuth.Enabled = False
+                        m_podeRegistar = True
 
-                Else
-                    pnReg.Visible = False
-                    Info.Text = "Falha ao validar autorizador..."
-                    m_podeRegistar = False
+                    Else
+                        pnReg.Visible = False
+                        Info.Text = "Falha ao validar autorizador..."
+                        m_podeRegistar = False
 
-                End If
+                    End If
 
+                End Using
             End Using
-        End Using
+        Catch ex As Exception
+            Info.Text = "Falha ao validar autorizador..." & vbCrLf & ex.GetBaseException().Message
+        End Try
 
     End Sub
 
@@ -277,6 +282,8 @@ Public Class frmMain
                 Comando.CommandType = CommandType.Text
                 Comando.CommandText = sSQL
                 Comando.Connection = connection
+                ' One transaction for the delete and the inserts, so a failed insert keeps the old rows.
+                Comando.Transaction = connection.BeginTransaction()
                 Comando.ExecuteNonQuery()   'executa 
                 ' Encriptar dados 
                 For i = 1 To 8
@@ -297,10 +304,14 @@ Public Class frmMain
                     End If
                 Next
 
+                Comando.Transaction.Commit()
                 connection.Close()
                 iOk = True
             Catch ex As SqlException
                 MsgBox(ex.Message, MsgBoxStyle.Critical, "Registo da assinatura digital...")
+            Finally
+                ' Closing also rolls back a transaction that was not committed.
+                If connection IsNot Nothing Then connection.Close()
             End Try
 
             If iOk Then

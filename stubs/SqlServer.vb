@@ -1,7 +1,7 @@
 ' Stand-in for the SQL Server of the invoicing database, for tries and tests on this machine; it is
 ' not SQL Server. It speaks the part of TDS 7.4 that SqlClient uses to log in and to run frmMain's
-' two statements on an in-memory ConfigDoc table (CodKey, InfoKey, Registo), and answers any other
-' statement with a SQL Server error. It prints the table after each change.
+' two statements, in a transaction, on an in-memory ConfigDoc table (CodKey, InfoKey, Registo), and
+' answers any other statement with a SQL Server error. It prints the table after each change.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -29,6 +29,8 @@ Public Module SqlServer
     Private Sub Sessao(c As TcpClient)
         Using c
             Dim _s = c.GetStream()
+            ' The rows as they stood when this session began its transaction.
+            Dim _copia As List(Of String()) = Nothing
             Try
                 Do
                     Dim _tipo As Byte
@@ -51,6 +53,19 @@ Public Module SqlServer
                             Resposta(_w, Encoding.Unicode.GetString(_m, _h, _m.Length - _h), New Dictionary(Of String, String), False)
                         Case &H3 ' RPC: sp_executesql with nvarchar parameters
                             Rpc(_m, _w)
+                        Case &HE ' Transaction manager: begin (5), commit (7) or rollback (8) after ALL_HEADERS
+                            Dim _pedido = BitConverter.ToInt16(_m, BitConverter.ToInt32(_m, 0))
+                            SyncLock ConfigDoc
+                                If _pedido = 8 Then ConfigDoc.Clear() : ConfigDoc.AddRange(_copia) : Mostrar()
+                                _copia = If(_pedido = 5, ConfigDoc.ToList(), Nothing)
+                            End SyncLock
+                            ' ENVCHANGE with the new and the old transaction descriptor, one of them empty
+                            If _pedido = 5 Then
+                                _w.Write(New Byte() {&HE3, 11, 0, 8, 8, 1, 0, 0, 0, 0, 0, 0, 0, 0})
+                            Else
+                                _w.Write(New Byte() {&HE3, 11, 0, CByte(_pedido + 2), 0, 8, 1, 0, 0, 0, 0, 0, 0, 0})
+                            End If
+                            Done(_w, &HFD, 0, 0)
                         Case Else
                             Continue Do
                     End Select

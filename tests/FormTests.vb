@@ -168,6 +168,13 @@ Public Class FormTests
             Assert.Equal("Falha ao validar autorizador...", _f.Info.Text)
             Assert.False(_f.pnReg.Visible)
         End Using
+        ' With the service out of reach, the failure shows in the box and does not escape the click.
+        Using _f = ComToken(True)
+            GetType(frmMain).GetField("m_AppDigital", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(_f, "http://127.0.0.1:1")
+            _f.btAuth.PerformClick()
+            Assert.StartsWith("Falha ao validar autorizador..." & vbCrLf, _f.Info.Text)
+            Assert.False(_f.pnReg.Visible)
+        End Using
     End Sub
 
     <Fact>
