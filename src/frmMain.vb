@@ -161,7 +161,7 @@ Public Class frmMain
 
                 Dim _msg As HttpRequestMessage = New HttpRequestMessage
 
-                Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), ("Obter Token..."), False)
+                Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), "Obter Token...", False)
                 _msg.Method = HttpMethod.Post
                 _msg.RequestUri = New Uri(m_AppDigital & "/authenticate")
 
@@ -175,14 +175,14 @@ Public Class frmMain
                 Using _response As HttpResponseMessage = Await _Http_Client.SendAsync(_msg)
                     ' A non-success status throws here and is reported by the Catch below.
                     _response.EnsureSuccessStatusCode()
-                    Dim res2a As String = Await _response.Content.ReadAsStringAsync()
+                    Dim _res As String = Await _response.Content.ReadAsStringAsync()
                     If _response.IsSuccessStatusCode Then
-                        Dim _d = JsonConvert.DeserializeObject(res2a)
+                        Dim _d = JsonConvert.DeserializeObject(_res)
                         m_Token = _d("access_token")
                         Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), "Token obtido com sucesso", True)
                     Else
                         m_Token = ""
-                        m_Mensagem = " Erro:" & vbCrLf & res2a
+                        m_Mensagem = " Erro:" & vbCrLf & _res
                         Me.Invoke(New PassarMsgDelegate(AddressOf MostraToken), m_Mensagem, False)
                     End If
                 End Using
