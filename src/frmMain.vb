@@ -118,7 +118,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub WebBrowser1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles web1.DocumentCompleted
+    Private Sub Web1_DocumentCompleted(sender As Object, e As WebBrowserDocumentCompletedEventArgs) Handles web1.DocumentCompleted
     End Sub
 
     Private Sub Web1_DocumentTitleChanged(sender As Object, e As EventArgs) Handles web1.DocumentTitleChanged
