@@ -28,7 +28,7 @@ Partial Class frmMain
         Me.txCode = New System.Windows.Forms.TextBox()
         Me.pnToken = New System.Windows.Forms.Panel()
         Me.pnReg = New System.Windows.Forms.Panel()
-        Me.Button1 = New System.Windows.Forms.Button()
+        Me.btReg = New System.Windows.Forms.Button()
         Me.Label8 = New System.Windows.Forms.Label()
         Me.pnAuth = New System.Windows.Forms.Panel()
         Me.btweb = New System.Windows.Forms.Button()
@@ -119,7 +119,7 @@ Partial Class frmMain
         'pnReg
         '
         Me.pnReg.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.pnReg.Controls.Add(Me.Button1)
+        Me.pnReg.Controls.Add(Me.btReg)
         Me.pnReg.Controls.Add(Me.Label8)
         Me.pnReg.Location = New System.Drawing.Point(12, 205)
         Me.pnReg.Name = "pnReg"
@@ -127,14 +127,14 @@ Partial Class frmMain
         Me.pnReg.TabIndex = 14
         Me.pnReg.Visible = False
         '
-        'Button1
+        'btReg
         '
-        Me.Button1.Location = New System.Drawing.Point(6, 49)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(327, 41)
-        Me.Button1.TabIndex = 14
-        Me.Button1.Text = "4 - Registar assinatura"
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.btReg.Location = New System.Drawing.Point(6, 49)
+        Me.btReg.Name = "btReg"
+        Me.btReg.Size = New System.Drawing.Size(327, 41)
+        Me.btReg.TabIndex = 14
+        Me.btReg.Text = "4 - Registar assinatura"
+        Me.btReg.UseVisualStyleBackColor = True
         '
         'Label8
         '
@@ -413,7 +413,7 @@ Partial Class frmMain
     Friend WithEvents pnAuth As System.Windows.Forms.Panel
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents pnReg As System.Windows.Forms.Panel
-    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents btReg As System.Windows.Forms.Button
     Friend WithEvents Label8 As System.Windows.Forms.Label
     Friend WithEvents btweb As System.Windows.Forms.Button
     Friend WithEvents Panel2 As System.Windows.Forms.Panel

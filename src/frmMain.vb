@@ -251,7 +251,7 @@ Public Class frmMain
         Process.Start(CStr(IIf(m_Teste, "https://gapi-dev.digitalsign.pt/#/authenticators", "https://gapi.digitalsign.pt/#/authenticators")))
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub BtReg_Click(sender As Object, e As EventArgs) Handles btReg.Click
         If m_podeRegistar Then
             Dim connection As SqlConnection
             Dim iOk As Boolean = False

@@ -112,7 +112,7 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub Button1BuildsTheAuthorizeUrlAndTypingACodeShowsTheTokenStep()
+    Public Sub StartButtonBuildsTheAuthorizeUrlAndTypingACodeShowsTheTokenStep()
         Using _f = Abrir(True)
             _f.txClienteID.Text = " CLI "
             _f.btopen.PerformClick()
@@ -200,7 +200,7 @@ Public Class FormTests
         End SyncLock
         Dim _f = Validado()
         Dim _esperado = {"ATIVA", _f.txClienteID.Text, _f.txSecret.Text, _f.txHttp.Text, _f.ecrToken.Text, _f.TOTPID.Text, _f.SECRET.Text, "CERT-TESTE"}
-        Dim _m = ComMensagens(Sub() _f.Button1.PerformClick(), DialogResult.OK)
+        Dim _m = ComMensagens(Sub() _f.btReg.PerformClick(), DialogResult.OK)
         Assert.Equal({"Registo da assinatura digital: Registo da assinatura efectuado com sucesso..."}, _m)
         Assert.True(_f.IsDisposed)
         SyncLock SqlServer.ConfigDoc
@@ -217,13 +217,13 @@ Public Class FormTests
     <Fact>
     Public Sub WithNoServerTheErrorShowsAndClosingAsksToAbandon()
         Dim _f = Validado("Server=127.0.0.1,1;Database=Faturacao;User Id=sa;Password=x;Connect Timeout=3")
-        Dim _m = ComMensagens(Sub() _f.Button1.PerformClick(), DialogResult.OK)
+        Dim _m = ComMensagens(Sub() _f.btReg.PerformClick(), DialogResult.OK)
         Assert.StartsWith("Registo da assinatura digital...: ", _m.Single())
         Assert.True(_f.Visible)
         _m = ComMensagens(Sub() _f.Close(), DialogResult.Cancel)
         Assert.Equal({"Faturacao (Ambiente de Teste): Assinatura não está registada. Pretende abandonar o processo"}, _m)
         Assert.True(_f.Visible)
-        ' Button 1 starts over, so closing no longer asks.
+        ' The start button starts over, so closing no longer asks.
         _f.btopen.PerformClick()
         Assert.Empty(ComMensagens(Sub() _f.Close(), DialogResult.Cancel, 0))
         Assert.True(_f.IsDisposed)
